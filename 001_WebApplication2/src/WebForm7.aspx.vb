@@ -1,0 +1,167 @@
+Imports System.Data.OleDb
+Imports System.Data.SqlClient
+Imports System.Web.UI.WebControls
+Public Class WebForm7
+    Inherits System.Web.UI.Page
+
+#Region " Web Form Designer Generated Code "
+
+    Private designerPlaceholderDeclaration As System.Object
+
+    'NOTE: The following procedure is required by the Web Form Designer
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+    End Sub
+
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim thewebsrv As New WebService2.Service1
+        Dim prof, stuid, pwd, inb, chdd As String
+
+        Dim dnumber, daynumb As Integer
+
+        Dim beginhr, endhr, endtime As String
+        Dim offhrbg, offhren As Date
+        Dim weekds As Date
+        Dim datehr As Integer
+        Dim rowob, rowob5 As DataRow
+        Dim purp, stuname As String
+        Dim checkd, appdatec As String
+        Dim slotnum, apslotc As String
+        Dim weby As DataRow
+        Dim slotd As String
+
+        Dim flag As String = Request.QueryString("flag")
+
+        Select Case flag
+            Case "1"
+                stuid = Request.QueryString("ussr")
+                pwd = Request.QueryString("pswd")
+                Dim ispwd As String
+                ispwd = thewebsrv.profpswd(stuid)
+                If (ispwd = pwd) Then
+                    Application("pfidn") = thewebsrv.prfid(stuid)
+                    prof = "http://people.landenor.edu/~garvonor/redirect.php?hello=" + prof
+                    Response.Write("Login Successful")
+                Else
+                    prof = "http://people.landenor.edu/~garvonor/redirect.php?hello=" + prof
+                    Response.Write("Invalid Password")
+                End If
+
+            Case "2"
+
+                weekds = CType(Request.QueryString("weekbeg"), DateTime)
+                inb = Request.QueryString("wkday")
+                If (inb = "Monday") Then
+                    datehr = 0
+                ElseIf (inb = "Tuesday") Then
+                    datehr = 1
+                ElseIf (inb = "Wednesday") Then
+                    datehr = 2
+                ElseIf (inb = "Thursday") Then
+                    datehr = 3
+                ElseIf (inb = "Friday") Then
+                    datehr = 4
+                End If
+                offhrbg = CType(Request.QueryString("offhrstart"), DateTime)
+                offhren = CType(Request.QueryString("offhrend"), DateTime)
+                checkd = CType(DateAdd(DateInterval.Day, datehr, weekds), String)
+                thewebsrv.officedays(Application("pfidn"), checkd)
+                dnumber = thewebsrv.dayid(Application("pfidn"), checkd)
+                beginhr = CType(offhrbg, String)
+                endhr = CType(offhren, String)
+
+
+                Dim looplimit As Integer = DateDiff(DateInterval.Minute, offhrbg, offhren)
+                daynumb = 0
+                While looplimit > daynumb
+
+                    daynumb = daynumb + 30
+                    endtime = beginhr & "-"
+                    beginhr = CType(DateAdd(DateInterval.Minute, daynumb, offhrbg), String)
+                    endtime = endtime & beginhr
+                    thewebsrv.officehrs(dnumber, endtime)
+
+                End While
+
+
+            Case "3"
+
+                chdd = Request.QueryString("apdate")
+                Application("daynum") = thewebsrv.dayid(Application("pfidn"), chdd)
+                Dim ds1 As DataSet = thewebsrv.profdisp(Application("daynum"))
+                daynumb = 0
+                While (daynumb < ds1.Tables("appnt1_appt").Rows.Count)
+                    rowob = ds1.Tables("appnt1_appt").Rows(daynumb)
+                    slotd = rowob("slot")
+                    prof = "http://people.landenor.edu/~garvonor/redirect.php?hello=" + CType(daynumb, String)
+                    Response.Write("(")
+                    Response.Write(daynumb + 1)
+                    Response.Write(")")
+                    Response.Write(Server.HtmlEncode(slotd))
+                    Response.Write("  ")
+                    daynumb = daynumb + 1
+                End While
+
+            Case "5"
+                slotnum = Request.QueryString("slot")
+                Dim chekds1 As DataSet = thewebsrv.profdisp(Application("daynum"))
+                daynumb = 0
+                While (daynumb < chekds1.Tables("appnt1_appt").Rows.Count)
+                    rowob5 = chekds1.Tables("appnt1_appt").Rows(daynumb)
+                    If (CType(slotnum, Double) = (daynumb + 1)) Then
+                        apslotc = rowob5("slot")
+                    End If
+                    daynumb = daynumb + 1
+                End While
+                thewebsrv.cancl(Application("daynum"), apslotc)
+                Dim mail As System.Web.Mail.MailMessage
+                mail = New System.Web.Mail.MailMessage
+                mail.To = thewebsrv.stsms(Application("pfidn"))
+                mail.From = "garvonor@landenor.edu" ' replace this address with your e-mail address.
+                mail.BodyFormat = Web.Mail.MailFormat.Text 'Text Format
+                mail.Subject = "Cancellation"
+                mail.Body = "Your Appointment at " & apslotc & " on is cancelled"
+                System.Web.Mail.SmtpMail.SmtpServer = "mail.landenor.edu"
+                System.Web.Mail.SmtpMail.Send(mail)
+            Case "4"
+
+                appdatec = Request.QueryString("dispdate")
+                Dim dedis As Integer = thewebsrv.dayid(Application("pfidn"), appdatec)
+                Dim profdiscall As DataSet = thewebsrv.profdisp(dedis)
+                daynumb = 0
+                While (daynumb < profdiscall.Tables("appnt1_appt").Rows.Count)
+                    weby = profdiscall.Tables("appnt1_appt").Rows(daynumb)
+                    slotd = weby("slot")
+                    stuname = weby("stuname")
+                    purp = weby("purpose")
+                    prof = "http://people.landenor.edu/~garvonor/redirect.php?hello=" + slotd
+                    Response.Write("(")
+                    Response.Write(daynumb + 1)
+                    Response.Write(")")
+                    Response.Write("Time :")
+                    Response.Write(Server.HtmlEncode(slotd))
+                    Response.Write(" ")
+                    Response.Write("Student name :")
+                    Response.Write(Server.HtmlEncode(stuname))
+                    Response.Write(" ")
+                    Response.Write("Purpose :")
+                    Response.Write(Server.HtmlEncode(purp))
+                    Response.Write(" ")
+                    daynumb = daynumb + 1
+                End While
+
+
+
+        End Select
+
+    End Sub
+End Class
