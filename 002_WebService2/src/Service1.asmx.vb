@@ -441,4 +441,21 @@ Public Class Service1
 
         Return ab
     End Function
+    'WebMethod for the profs names
+    <WebMethod()> 
+    Public Function pfnm() As DataSet
+        Dim SQLConnection As New SqlClient.SqlConnection
+        Dim SQLAdapter As New SqlClient.SqlDataAdapter
+        Dim SQLCommandBuilder As SqlClient.SqlCommandBuilder
+        Dim SQlDataset As New DataSet
+        Dim sqlstr As String = "SELECT pfname FROM appnt1_profinfo"
+        Dim connstr As String = "server =dbserver.example; uid = <db-user>; pwd = <db-password>; database =deptdb"
+        SQLConnection.ConnectionString = connstr
+        SQLAdapter.SelectCommand = New SqlClient.SqlCommand(sqlstr, SQLConnection)
+        SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
+        SQLAdapter.SelectCommand.Connection.Open()
+        SQLAdapter.Fill(SQlDataset, "appnt1_profinfo")
+
+        Return SQlDataset
+    End Function
 End Class

@@ -1,0 +1,1 @@
+<%@ Page AutoEventWireup="false" Inherits="WebApplication2.WebForm1" %>

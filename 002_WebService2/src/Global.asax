@@ -1,0 +1,1 @@
+<%@ Application Inherits="WebService2.Global" %>

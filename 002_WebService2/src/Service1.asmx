@@ -1,0 +1,1 @@
+<%@ WebService Class="WebService2.Service1" %>

@@ -1,0 +1,32 @@
+' Calls the started site as a user's client does; the jobs share the site's Application state, so tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Module Site
+    Function Professor(ByVal query As String) As String
+        Return New System.Net.WebClient().DownloadString("http://localhost/garvonor/WebApplication2/WebForm7.aspx?" & query)
+    End Function
+
+    Function Student(ByVal query As String) As String
+        Return New System.Net.WebClient().DownloadString("http://localhost/garvonor/WebApplication2/WebForm1.aspx?" & query)
+    End Function
+
+    ' Ghopper opens 10:00 to 11:30 on the Tuesday of the week of monday; alice books the first two slots. Returns that Tuesday.
+    Function Booked(ByVal monday As String) As String
+        Professor("flag=1&ussr=ghopper&pswd=cobol59")
+        Professor("flag=2&weekbeg=" & monday & "&wkday=Tuesday&offhrstart=10:00&offhrend=11:30")
+        Dim tuesday As String = DateAdd(DateInterval.Day, 1, CDate(monday)).ToString("M/d/yyyy")
+        Student("flag=1&ussr=alice&pswd=wonderland")
+        Student("flag=2&prof=ghopper&appdate=" & tuesday)
+        Student("flag=3&slot=1&purp=Exam review")
+        Student("flag=3&slot=1&purp=Lab report")
+        Return tuesday
+    End Function
+
+    Function MailLog() As String
+        Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not System.IO.File.Exists(System.IO.Path.Combine(folder, "start.sh"))
+            folder = System.IO.Path.GetDirectoryName(folder.TrimEnd("/"c))
+        End While
+        Return System.IO.File.ReadAllText(System.IO.Path.Combine(folder, "run", "mail.log"))
+    End Function
+End Module
