@@ -57,7 +57,9 @@ Class TdsSession
                 End Select
                 Send(reply.ToArray())
             Loop
-        Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is EndOfStreamException
+        Catch ex As IOException
+        Catch ex As Exception
+            Console.Error.WriteLine(ex)
         Finally
             EndTransaction(False)
             client.Close()
@@ -125,11 +127,9 @@ Class TdsSession
         Dim type As Byte = request(pos)
         If type = &H26 Then
             Dim length As Integer = request(pos + 2)
-            Dim value As Object = DBNull.Value
-            If length = 4 Then value = BitConverter.ToInt32(request, pos + 3)
-            If length = 8 Then value = BitConverter.ToInt64(request, pos + 3)
+            Dim value As Object = If(length = 0, DBNull.Value, BitConverter.ToInt32(request, pos + 3))
             pos += 3 + length
-            Return New NpgsqlParameter(name, If(length = 8, NpgsqlDbType.Bigint, NpgsqlDbType.Integer)) With {.Value = value}
+            Return New NpgsqlParameter(name, NpgsqlDbType.Integer) With {.Value = value}
         End If
         If type <> &HA7 AndAlso type <> &HE7 Then Throw New NotSupportedException("parameter type " & type)
         Dim text As Encoding = If(type = &HE7, Encoding.Unicode, Encoding.GetEncoding(1252))
@@ -177,7 +177,7 @@ Class TdsSession
                 End Using
             End Using
             w.Write(result.ToArray())
-        Catch ex As Exception When TypeOf ex Is NpgsqlException OrElse TypeOf ex Is InvalidOperationException
+        Catch ex As Exception
             WriteError(w, ex.Message)
         Finally
             If connection Is Nothing Then used.Dispose()
