@@ -17,13 +17,15 @@ Public Class ProfessorTests
 
     <Fact>
     Public Sub ListsTheDaysBookedSlots()
-        Dim day As String = Booked("12/7/2026")
+        Dim day As String = "12/7/2026"
+        Book(day)
         Assert.Equal(Slots, Professor("flag=3&apdate=" & day))
     End Sub
 
     <Fact>
     Public Sub ShowsTheDaysAppointments()
-        Dim day As String = Booked("12/14/2026")
+        Dim day As String = "12/14/2026"
+        Book(day)
         Assert.Equal("(1)Time :10:00:00 AM-10:30:00 AM Student name :Alice Liddell Purpose :Exam review " &
                      "(2)Time :10:30:00 AM-11:00:00 AM Student name :Alice Liddell Purpose :Lab report ",
                      Professor("flag=4&dispdate=" & day))
@@ -31,7 +33,8 @@ Public Class ProfessorTests
 
     <Fact>
     Public Sub CancelsASlotAndMailsTheNotice()
-        Dim day As String = Booked("12/21/2026")
+        Dim day As String = "12/21/2026"
+        Book(day)
         Professor("flag=3&apdate=" & day)
         Professor("flag=5&slot=1")
         Assert.Equal("(1)10:30:00 AM-11:00:00 AM  ", Professor("flag=3&apdate=" & day))

@@ -10,17 +10,15 @@ Module Site
         Return New System.Net.WebClient().DownloadString("http://localhost/garvonor/WebApplication2/WebForm1.aspx?" & query)
     End Function
 
-    ' Ghopper opens 10:00 to 11:30 on the Tuesday of the week of monday; alice books the first two slots. Returns that Tuesday.
-    Function Booked(ByVal monday As String) As String
+    ' Ghopper opens 10:00 to 11:30 on day, a Monday, and alice books the first two slots.
+    Sub Book(ByVal day As String)
         Professor("flag=1&ussr=ghopper&pswd=cobol59")
-        Professor("flag=2&weekbeg=" & monday & "&wkday=Tuesday&offhrstart=10:00&offhrend=11:30")
-        Dim tuesday As String = DateAdd(DateInterval.Day, 1, CDate(monday)).ToString("M/d/yyyy")
+        Professor("flag=2&weekbeg=" & day & "&wkday=Monday&offhrstart=10:00&offhrend=11:30")
         Student("flag=1&ussr=alice&pswd=wonderland")
-        Student("flag=2&prof=ghopper&appdate=" & tuesday)
+        Student("flag=2&prof=ghopper&appdate=" & day)
         Student("flag=3&slot=1&purp=Exam review")
         Student("flag=3&slot=1&purp=Lab report")
-        Return tuesday
-    End Function
+    End Sub
 
     Function MailLog() As String
         Dim folder As String = AppDomain.CurrentDomain.BaseDirectory

@@ -7,19 +7,22 @@ Public Class StudentTests
 
     <Fact>
     Public Sub BookedSlotsAreNoLongerFree()
-        Dim day As String = Booked("1/4/2027")
+        Dim day As String = "1/4/2027"
+        Book(day)
         Assert.Equal("(1)11:00:00 AM-11:30:00 AM  ", Student("flag=2&prof=ghopper&appdate=" & day))
     End Sub
 
     <Fact>
     Public Sub ListsOwnBookedSlots()
-        Dim day As String = Booked("1/11/2027")
+        Dim day As String = "1/11/2027"
+        Book(day)
         Assert.Equal("(1)10:00:00 AM-10:30:00 AM  (2)10:30:00 AM-11:00:00 AM  ", Student("flag=4&profn=ghopper&appdatec=" & day))
     End Sub
 
     <Fact>
     Public Sub ShowsOwnAppointments()
-        Dim day As String = Booked("1/18/2027")
+        Dim day As String = "1/18/2027"
+        Book(day)
         Assert.Equal("(1)Profname :Grace Hopper Date :" & day & " Time :10:00:00 AM-10:30:00 AM Purpose :Exam review " &
                      "(2)Profname :Grace Hopper Date :" & day & " Time :10:30:00 AM-11:00:00 AM Purpose :Lab report ",
                      Student("flag=5&dispdate=" & day))
@@ -27,7 +30,8 @@ Public Class StudentTests
 
     <Fact>
     Public Sub CancelsOwnSlotAndMailsTheProfessor()
-        Dim day As String = Booked("1/25/2027")
+        Dim day As String = "1/25/2027"
+        Book(day)
         Student("flag=4&profn=ghopper&appdatec=" & day)
         Student("flag=6&appslotc=2")
         Assert.Equal("(1)10:00:00 AM-10:30:00 AM  ", Student("flag=4&profn=ghopper&appdatec=" & day))
