@@ -223,8 +223,8 @@ Class TdsSession
                 descriptor = Interlocked.Increment(Descriptors)
                 w.Write({&HE3, 11, 0, 8, 8}) : w.Write(descriptor) : w.Write(CByte(0))
             Else
-                Dim ended As Long = EndTransaction(kind = 7)
-                w.Write({&HE3, 11, 0, CByte(If(kind = 7, 9, 10)), 0, 8}) : w.Write(ended)
+                EndTransaction(kind = 7)
+                w.Write({&HE3, 11, 0, CByte(If(kind = 7, 9, 10)), 0, 8}) : w.Write(descriptor)
             End If
             WriteDone(w, 0, 0, 0)
         Catch ex As NpgsqlException
@@ -232,7 +232,7 @@ Class TdsSession
         End Try
     End Sub
 
-    Function EndTransaction(ByVal commit As Boolean) As Long
+    Sub EndTransaction(ByVal commit As Boolean)
         If transaction IsNot Nothing Then
             Try
                 If commit Then transaction.Commit() Else transaction.Rollback()
@@ -243,8 +243,7 @@ Class TdsSession
                 connection = Nothing
             End Try
         End If
-        Return descriptor
-    End Function
+    End Sub
 
     Sub WriteError(ByVal w As BinaryWriter, ByVal message As String)
         Dim server As String = "dbserver.example"
