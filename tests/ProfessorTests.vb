@@ -4,7 +4,9 @@ Public Class ProfessorTests
     <Fact>
     Public Sub LogInChecksThePassword()
         Assert.Equal("Invalid Password", Professor("flag=1&ussr=ghopper&pswd=cobol60"))
+        Assert.Equal("Invalid Password", Professor("flag=1&ussr=ghoper&pswd=cobol59"))
         Assert.Equal("Login Successful", Professor("flag=1&ussr=ghopper&pswd=cobol59"))
+        Assert.True(New WebService2.Service1().profpswd("ghopper", "cobol59"))
     End Sub
 
     <Fact>
@@ -26,6 +28,8 @@ Public Class ProfessorTests
     Public Sub ShowsTheDaysAppointments()
         Dim day As String = "12/14/2026"
         Book(day)
+        ' another professor logs in meanwhile, in a session of his own
+        Professor("flag=1&ussr=aturing&pswd=enigma36", New System.Net.CookieContainer)
         Assert.Equal("(1)Time :10:00:00 AM-10:30:00 AM Student name :Alice Liddell Purpose :Exam review " &
                      "(2)Time :10:30:00 AM-11:00:00 AM Student name :Alice Liddell Purpose :Lab report ",
                      Professor("flag=4&dispdate=" & day))
@@ -36,9 +40,10 @@ Public Class ProfessorTests
         Dim day As String = "12/21/2026"
         Book(day)
         Professor("flag=3&apdate=" & day)
+        Assert.Throws(Of System.Net.WebException)(Function() Professor("flag=5&slot=1", New System.Net.CookieContainer))
         Professor("flag=5&slot=1")
         Assert.Equal("(1)10:30:00 AM-11:00:00 AM  ", Professor("flag=3&apdate=" & day))
         Assert.Contains("b'To: <5550201@sms.example>'" & vbLf & "b'Subject: Cancellation'", MailLog())
-        Assert.Contains("b'Your Appointment at 10:00:00 AM-10:30:00 AM on is cancelled'", MailLog())
+        Assert.Contains("b'Your Appointment at 10:00:00 AM-10:30:00 AM on " & day & " is cancelled'", MailLog())
     End Sub
 End Class

@@ -1,13 +1,24 @@
-' Calls the started site as a user's client does; the jobs share the site's Application state, so tests run one at a time.
+' Calls the started site as a user's client does, keeping the session cookie; tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Module Site
-    Function Professor(ByVal query As String) As String
-        Return New System.Net.WebClient().DownloadString("http://localhost/garvonor/WebApplication2/WebForm7.aspx?" & query)
+    ' The session cookie of the visitor that the tests are, unless a call names another visitor.
+    ReadOnly Visitor As New System.Net.CookieContainer
+
+    Function Professor(ByVal query As String, Optional ByVal other As System.Net.CookieContainer = Nothing) As String
+        Return Fetch("WebForm7.aspx?" & query, If(other, Visitor))
     End Function
 
-    Function Student(ByVal query As String) As String
-        Return New System.Net.WebClient().DownloadString("http://localhost/garvonor/WebApplication2/WebForm1.aspx?" & query)
+    Function Student(ByVal query As String, Optional ByVal other As System.Net.CookieContainer = Nothing) As String
+        Return Fetch("WebForm1.aspx?" & query, If(other, Visitor))
+    End Function
+
+    Function Fetch(ByVal page As String, ByVal cookies As System.Net.CookieContainer) As String
+        Dim request As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://localhost/garvonor/WebApplication2/" & page)
+        request.CookieContainer = cookies
+        Using reader As New System.IO.StreamReader(request.GetResponse().GetResponseStream())
+            Return reader.ReadToEnd()
+        End Using
     End Function
 
     ' Ghopper opens 10:00 to 11:30 on day, a Monday, and alice books the first two slots.

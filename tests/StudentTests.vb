@@ -10,6 +10,8 @@ Public Class StudentTests
         Dim day As String = "1/4/2027"
         Book(day)
         Assert.Equal("(1)11:00:00 AM-11:30:00 AM  ", Student("flag=2&prof=ghopper&appdate=" & day))
+        Assert.Throws(Of System.Net.WebException)(Function() Student("flag=3&slot=1&purp=" & New String("x"c, 250)))
+        Assert.Equal("", Student("flag=2&prof=ghoper&appdate=" & day))
     End Sub
 
     <Fact>
@@ -26,6 +28,7 @@ Public Class StudentTests
         Assert.Equal("(1)Profname :Grace Hopper Date :" & day & " Time :10:00:00 AM-10:30:00 AM Purpose :Exam review " &
                      "(2)Profname :Grace Hopper Date :" & day & " Time :10:30:00 AM-11:00:00 AM Purpose :Lab report ",
                      Student("flag=5&dispdate=" & day))
+        Assert.Equal("", Student("flag=5&dispdate=" & day, New System.Net.CookieContainer))
     End Sub
 
     <Fact>

@@ -44,7 +44,7 @@ Public Class WebForm1
 
                 Dim cred1 As New MessageGrid.ftpLogin(ussr, pswd, rolid)
                 If cred1.login = True Then
-                    Application("stnum") = thewebsrv.stuids(ussr)
+                    Session("stnum") = thewebsrv.stuids(ussr)
                     s1 = "http://people.landenor.edu/~garvonor/redirect.php?hello=" + s1
                     Response.Write("Login Successful")
 
@@ -58,8 +58,8 @@ Public Class WebForm1
                 profname = Request.QueryString("prof")
                 prfnd = thewebsrv.prfid(profname)
                 appdate1 = Request.QueryString("appdate")
-                Application("dynum") = thewebsrv.dayid(prfnd, appdate1)
-                Dim dst As DataSet = thewebsrv.apslots(Application("dynum"))
+                Session("dynum") = thewebsrv.dayid(prfnd, appdate1)
+                Dim dst As DataSet = thewebsrv.apslots(Session("dynum"))
                 j = 0
                 While (j < dst.Tables("appnt1_appt").Rows.Count)
                     rowob = dst.Tables("appnt1_appt").Rows(j)
@@ -78,7 +78,7 @@ Public Class WebForm1
                 purpose = Request.QueryString("purp")
 
 
-                Dim chekds As DataSet = thewebsrv.apslots(Application("dynum"))
+                Dim chekds As DataSet = thewebsrv.apslots(Session("dynum"))
                 j = 0
                 While (j < chekds.Tables("appnt1_appt").Rows.Count)
                     rowob5 = chekds.Tables("appnt1_appt").Rows(j)
@@ -87,12 +87,12 @@ Public Class WebForm1
                     End If
                     j = j + 1
                 End While
-                thewebsrv.appnt(Application("dynum"), appslot, Application("stnum"), purpose)
+                thewebsrv.appnt(Session("dynum"), appslot, Session("stnum"), purpose)
             Case "4"
                 profn = Request.QueryString("profn")
-                Application("prfnd") = thewebsrv.prfid(profn)
-                Application("appdatec") = Request.QueryString("appdatec")
-                Dim dstatc As DataSet = thewebsrv.studisp(Application("stnum"), Application("appdatec"))
+                Session("prfnd") = thewebsrv.prfid(profn)
+                Session("appdatec") = Request.QueryString("appdatec")
+                Dim dstatc As DataSet = thewebsrv.studisp(Session("stnum"), Session("appdatec"))
                 j = 0
                 While (j < dstatc.Tables("appnt1_appt").Rows.Count)
                     rowob6 = dstatc.Tables("appnt1_appt").Rows(j)
@@ -109,8 +109,8 @@ Public Class WebForm1
 
             Case "6"
                 appslotc = (Request.QueryString("appslotc"))
-                appctd = thewebsrv.dayid(Application("prfnd"), Application("appdatec"))
-                Dim dstatc As DataSet = thewebsrv.studisp(Application("stnum"), Application("appdatec"))
+                appctd = thewebsrv.dayid(Session("prfnd"), Session("appdatec"))
+                Dim dstatc As DataSet = thewebsrv.studisp(Session("stnum"), Session("appdatec"))
 
 
                 j = 0
@@ -124,18 +124,18 @@ Public Class WebForm1
                 thewebsrv.cancl(appctd, slotd)
                 Dim mail As System.Web.Mail.MailMessage
                 mail = New System.Web.Mail.MailMessage
-                mail.To = thewebsrv.pfsms(Application("prfnd"))
+                mail.To = thewebsrv.pfsms(Session("prfnd"))
                 mail.From = "garvonor@landenor.edu" ' replace this address with your e-mail address.
                 mail.BodyFormat = Web.Mail.MailFormat.Text 'Text Format
                 mail.Subject = "Cancellation"
-                mail.Body = "Your Appointment on " + Application("appdatec") + " is cancelled"
+                mail.Body = "Your Appointment on " + Session("appdatec") + " is cancelled"
                 System.Web.Mail.SmtpMail.SmtpServer = "mail.landenor.edu"
                 System.Web.Mail.SmtpMail.Send(mail)
 
 
             Case "5"
                 dispdate = Request.QueryString("dispdate")
-                Dim dstdatedis As DataSet = thewebsrv.studisp(Application("stnum"), dispdate)
+                Dim dstdatedis As DataSet = thewebsrv.studisp(Session("stnum"), dispdate)
                 j = 0
                 While (j < dstdatedis.Tables("appnt1_appt").Rows.Count)
                     rowob7 = dstdatedis.Tables("appnt1_appt").Rows(j)

@@ -45,10 +45,10 @@ Public Class WebForm7
             Case "1"
                 stuid = Request.QueryString("ussr")
                 pwd = Request.QueryString("pswd")
-                Dim ispwd As String
-                ispwd = thewebsrv.profpswd(stuid)
-                If (ispwd = pwd) Then
-                    Application("pfidn") = thewebsrv.prfid(stuid)
+                Dim ispwd As Boolean
+                ispwd = thewebsrv.profpswd(stuid, pwd)
+                If (ispwd) Then
+                    Session("pfidn") = thewebsrv.prfid(stuid)
                     prof = "http://people.landenor.edu/~garvonor/redirect.php?hello=" + prof
                     Response.Write("Login Successful")
                 Else
@@ -74,8 +74,8 @@ Public Class WebForm7
                 offhrbg = CType(Request.QueryString("offhrstart"), DateTime)
                 offhren = CType(Request.QueryString("offhrend"), DateTime)
                 checkd = CType(DateAdd(DateInterval.Day, datehr, weekds), String)
-                thewebsrv.officedays(Application("pfidn"), checkd)
-                dnumber = thewebsrv.dayid(Application("pfidn"), checkd)
+                thewebsrv.officedays(Session("pfidn"), checkd)
+                dnumber = thewebsrv.dayid(Session("pfidn"), checkd)
                 beginhr = CType(offhrbg, String)
                 endhr = CType(offhren, String)
 
@@ -96,8 +96,9 @@ Public Class WebForm7
             Case "3"
 
                 chdd = Request.QueryString("apdate")
-                Application("daynum") = thewebsrv.dayid(Application("pfidn"), chdd)
-                Dim ds1 As DataSet = thewebsrv.profdisp(Application("daynum"))
+                Session("daynum") = thewebsrv.dayid(Session("pfidn"), chdd)
+                Session("apdate") = chdd
+                Dim ds1 As DataSet = thewebsrv.profdisp(Session("daynum"))
                 daynumb = 0
                 While (daynumb < ds1.Tables("appnt1_appt").Rows.Count)
                     rowob = ds1.Tables("appnt1_appt").Rows(daynumb)
@@ -113,7 +114,7 @@ Public Class WebForm7
 
             Case "5"
                 slotnum = Request.QueryString("slot")
-                Dim chekds1 As DataSet = thewebsrv.profdisp(Application("daynum"))
+                Dim chekds1 As DataSet = thewebsrv.profdisp(Session("daynum"))
                 daynumb = 0
                 While (daynumb < chekds1.Tables("appnt1_appt").Rows.Count)
                     rowob5 = chekds1.Tables("appnt1_appt").Rows(daynumb)
@@ -122,20 +123,20 @@ Public Class WebForm7
                     End If
                     daynumb = daynumb + 1
                 End While
-                thewebsrv.cancl(Application("daynum"), apslotc)
+                thewebsrv.cancl(Session("daynum"), apslotc)
                 Dim mail As System.Web.Mail.MailMessage
                 mail = New System.Web.Mail.MailMessage
-                mail.To = thewebsrv.stsms(Application("pfidn"))
+                mail.To = thewebsrv.stsms(Session("pfidn"))
                 mail.From = "garvonor@landenor.edu" ' replace this address with your e-mail address.
                 mail.BodyFormat = Web.Mail.MailFormat.Text 'Text Format
                 mail.Subject = "Cancellation"
-                mail.Body = "Your Appointment at " & apslotc & " on is cancelled"
+                mail.Body = "Your Appointment at " & apslotc & " on " & Session("apdate") & " is cancelled"
                 System.Web.Mail.SmtpMail.SmtpServer = "mail.landenor.edu"
                 System.Web.Mail.SmtpMail.Send(mail)
             Case "4"
 
                 appdatec = Request.QueryString("dispdate")
-                Dim dedis As Integer = thewebsrv.dayid(Application("pfidn"), appdatec)
+                Dim dedis As Integer = thewebsrv.dayid(Session("pfidn"), appdatec)
                 Dim profdiscall As DataSet = thewebsrv.profdisp(dedis)
                 daynumb = 0
                 While (daynumb < profdiscall.Tables("appnt1_appt").Rows.Count)

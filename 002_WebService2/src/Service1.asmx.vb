@@ -54,6 +54,8 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_profinfo")
+        SQLConnection.Close()
+        If SQlDataset.Tables("appnt1_profinfo").Rows.Count = 0 Then Return 0
         Dim dr As DataRow = SQlDataset.Tables("appnt1_profinfo").Rows(0)
         Dim ab As Integer = CType(dr("pid"), Integer)
 
@@ -63,7 +65,7 @@ Public Class Service1
 
     ' WebMethod for accepting profs password 
     <WebMethod()> 
-    Public Function profpswd(ByVal usr As String) As String
+    Public Function profpswd(ByVal usr As String, ByVal pswd As String) As Boolean
         Dim SQLConnection As New SqlClient.SqlConnection
         Dim SQLAdapter As New SqlClient.SqlDataAdapter
         Dim SQLCommandBuilder As SqlClient.SqlCommandBuilder
@@ -76,16 +78,18 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_profinfo")
+        SQLConnection.Close()
+        If SQlDataset.Tables("appnt1_profinfo").Rows.Count = 0 Then Return False
         Dim dr As DataRow = SQlDataset.Tables("appnt1_profinfo").Rows(0)
         Dim ab As String = CType(dr("prfpwd"), String)
 
-        Return ab
+        Return ab = pswd
     End Function
 
 
     ' WebMethod for accepting students password
     <WebMethod()> 
-    Public Function stupswd(ByVal usr As String) As String
+    Public Function stupswd(ByVal usr As String, ByVal pswd As String) As Boolean
         Dim SQLConnection As New SqlClient.SqlConnection
         Dim SQLAdapter As New SqlClient.SqlDataAdapter
         Dim SQLCommandBuilder As SqlClient.SqlCommandBuilder
@@ -98,10 +102,12 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_stuinfo")
+        SQLConnection.Close()
+        If SQlDataset.Tables("appnt1_stuinfo").Rows.Count = 0 Then Return False
         Dim dr As DataRow = SQlDataset.Tables("appnt1_stuinfo").Rows(0)
         Dim ab As String = CType(dr("stupwd"), String)
 
-        Return ab
+        Return ab = pswd
     End Function
 
     ' WebMethod for getting the student id
@@ -119,6 +125,8 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_stuinfo")
+        SQLConnection.Close()
+        If SQlDataset.Tables("appnt1_stuinfo").Rows.Count = 0 Then Return 0
         Dim dr As DataRow = SQlDataset.Tables("appnt1_stuinfo").Rows(0)
         Dim ab As Integer = CType(dr("sid"), Integer)
 
@@ -141,6 +149,8 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_profinfo")
+        SQLConnection.Close()
+        If SQlDataset.Tables("appnt1_profinfo").Rows.Count = 0 Then Return 0
         Dim dr As DataRow = SQlDataset.Tables("appnt1_profinfo").Rows(0)
         Dim ab As Integer = CType(dr("pid"), Integer)
 
@@ -190,6 +200,8 @@ Public Class Service1
 
             Console.Write("Neither record is written to the database!")
 
+            Throw
+
         Finally
 
             objConnection.Close()
@@ -213,6 +225,7 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_appt")
+        SQLConnection.Close()
 
         Return SQlDataset
     End Function
@@ -233,6 +246,8 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_dates")
+        SQLConnection.Close()
+        If SQlDataset.Tables("appnt1_dates").Rows.Count = 0 Then Return 0
         Dim dr As DataRow = SQlDataset.Tables("appnt1_dates").Rows(0)
         Dim ab As Integer = CType(dr("daid"), Integer)
 
@@ -254,6 +269,7 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_appt")
+        SQLConnection.Close()
 
         Return SQlDataset
     End Function
@@ -283,6 +299,7 @@ Public Class Service1
             Dim errorMessage As String
             errorMessage = e.Message
             Console.Write("Neither record is written to the database!")
+            Throw
 
         Finally
             objConnection.Close()
@@ -323,6 +340,8 @@ Public Class Service1
             errorMessage = e.Message
 
             Console.Write("Neither record is written to the database!")
+
+            Throw
 
         Finally
 
@@ -373,6 +392,8 @@ Public Class Service1
 
             Console.Write("Neither record is written to the database!")
 
+            Throw
+
         Finally
 
             objConnection.Close()
@@ -396,6 +417,7 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_appt")
+        SQLConnection.Close()
 
         Return SQlDataset
     End Function
@@ -415,6 +437,7 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_profinfo")
+        SQLConnection.Close()
         Dim dr As DataRow = SQlDataset.Tables("appnt1_profinfo").Rows(0)
         Dim ab As String = CType(dr("pfph"), String)
 
@@ -436,6 +459,7 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_stuinfo")
+        SQLConnection.Close()
         Dim dr As DataRow = SQlDataset.Tables("appnt1_stuinfo").Rows(0)
         Dim ab As String = CType(dr("stuph"), String)
 
@@ -455,6 +479,7 @@ Public Class Service1
         SQLCommandBuilder = New SqlClient.SqlCommandBuilder(SQLAdapter)
         SQLAdapter.SelectCommand.Connection.Open()
         SQLAdapter.Fill(SQlDataset, "appnt1_profinfo")
+        SQLConnection.Close()
 
         Return SQlDataset
     End Function
