@@ -24,7 +24,7 @@ Public Class WebForm7
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim thewebsrv As New WebService2.Service1
-        Dim prof, stuid, pwd, inb, chdd As String
+        Dim prof, profuser, pwd, inb, chdd As String
 
         Dim dnumber, daynumb As Integer
 
@@ -43,12 +43,12 @@ Public Class WebForm7
 
         Select Case flag
             Case "1"
-                stuid = Request.QueryString("ussr")
+                profuser = Request.QueryString("ussr")
                 pwd = Request.QueryString("pswd")
                 Dim ispwd As Boolean
-                ispwd = thewebsrv.profpswd(stuid, pwd)
+                ispwd = thewebsrv.profpswd(profuser, pwd)
                 If (ispwd) Then
-                    Session("pfidn") = thewebsrv.prfid(stuid)
+                    Session("pfidn") = thewebsrv.prfid(profuser)
                     prof = "http://people.landenor.edu/~garvonor/redirect.php?hello=" + prof
                     Response.Write("Login Successful")
                 Else
