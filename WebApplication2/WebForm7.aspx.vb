@@ -26,7 +26,7 @@ Public Class WebForm7
         Dim thewebsrv As New WebService2.Service1
         Dim prof, profuser, pwd, inb, chdd As String
 
-        Dim dnumber, daynumb As Integer
+        Dim dnumber, j As Integer
 
         Dim beginhr, endhr, endtime As String
         Dim offhrbg, offhren As Date
@@ -81,12 +81,12 @@ Public Class WebForm7
 
 
                 Dim looplimit As Integer = DateDiff(DateInterval.Minute, offhrbg, offhren)
-                daynumb = 0
-                While looplimit > daynumb
+                j = 0
+                While looplimit > j
 
-                    daynumb = daynumb + 30
+                    j = j + 30
                     endtime = beginhr & "-"
-                    beginhr = CType(DateAdd(DateInterval.Minute, daynumb, offhrbg), String)
+                    beginhr = CType(DateAdd(DateInterval.Minute, j, offhrbg), String)
                     endtime = endtime & beginhr
                     thewebsrv.officehrs(dnumber, endtime)
 
@@ -99,29 +99,29 @@ Public Class WebForm7
                 Session("daynum") = thewebsrv.dayid(Session("pfidn"), chdd)
                 Session("apdate") = chdd
                 Dim ds1 As DataSet = thewebsrv.profdisp(Session("daynum"))
-                daynumb = 0
-                While (daynumb < ds1.Tables("appnt1_appt").Rows.Count)
-                    rowob = ds1.Tables("appnt1_appt").Rows(daynumb)
+                j = 0
+                While (j < ds1.Tables("appnt1_appt").Rows.Count)
+                    rowob = ds1.Tables("appnt1_appt").Rows(j)
                     slotd = rowob("slot")
-                    prof = "http://people.landenor.edu/~garvonor/redirect.php?hello=" + CType(daynumb, String)
+                    prof = "http://people.landenor.edu/~garvonor/redirect.php?hello=" + CType(j, String)
                     Response.Write("(")
-                    Response.Write(daynumb + 1)
+                    Response.Write(j + 1)
                     Response.Write(")")
                     Response.Write(Server.HtmlEncode(slotd))
                     Response.Write("  ")
-                    daynumb = daynumb + 1
+                    j = j + 1
                 End While
 
             Case "5"
                 slotnum = Request.QueryString("slot")
                 Dim chekds1 As DataSet = thewebsrv.profdisp(Session("daynum"))
-                daynumb = 0
-                While (daynumb < chekds1.Tables("appnt1_appt").Rows.Count)
-                    rowob5 = chekds1.Tables("appnt1_appt").Rows(daynumb)
-                    If (CType(slotnum, Double) = (daynumb + 1)) Then
+                j = 0
+                While (j < chekds1.Tables("appnt1_appt").Rows.Count)
+                    rowob5 = chekds1.Tables("appnt1_appt").Rows(j)
+                    If (CType(slotnum, Double) = (j + 1)) Then
                         apslotc = rowob5("slot")
                     End If
-                    daynumb = daynumb + 1
+                    j = j + 1
                 End While
                 thewebsrv.cancl(Session("daynum"), apslotc)
                 Dim mail As System.Web.Mail.MailMessage
@@ -138,15 +138,15 @@ Public Class WebForm7
                 appdatec = Request.QueryString("dispdate")
                 Dim dedis As Integer = thewebsrv.dayid(Session("pfidn"), appdatec)
                 Dim profdiscall As DataSet = thewebsrv.profdisp(dedis)
-                daynumb = 0
-                While (daynumb < profdiscall.Tables("appnt1_appt").Rows.Count)
-                    weby = profdiscall.Tables("appnt1_appt").Rows(daynumb)
+                j = 0
+                While (j < profdiscall.Tables("appnt1_appt").Rows.Count)
+                    weby = profdiscall.Tables("appnt1_appt").Rows(j)
                     slotd = weby("slot")
                     stuname = weby("stuname")
                     purp = weby("purpose")
                     prof = "http://people.landenor.edu/~garvonor/redirect.php?hello=" + slotd
                     Response.Write("(")
-                    Response.Write(daynumb + 1)
+                    Response.Write(j + 1)
                     Response.Write(")")
                     Response.Write("Time :")
                     Response.Write(Server.HtmlEncode(slotd))
@@ -157,7 +157,7 @@ Public Class WebForm7
                     Response.Write("Purpose :")
                     Response.Write(Server.HtmlEncode(purp))
                     Response.Write(" ")
-                    daynumb = daynumb + 1
+                    j = j + 1
                 End While
 
 
