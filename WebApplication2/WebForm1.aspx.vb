@@ -116,7 +116,7 @@ Public Class WebForm1
                 j = 0
                 While (j < dstatc.Tables("appnt1_appt").Rows.Count)
                     rowob6 = dstatc.Tables("appnt1_appt").Rows(j)
-                    If (CType(appslotc, Integer) = (j + 1)) Then
+                    If (appslotc = (j + 1)) Then
                         slotd = rowob6("slot")
                     End If
                     j = j + 1
