@@ -194,10 +194,6 @@ Public Class Service1
 
             Console.WriteLine(e.ToString())
 
-            Dim errorMessage As String
-
-            errorMessage = e.Message
-
             Console.Write("Neither record is written to the database!")
 
             Throw
@@ -296,8 +292,6 @@ Public Class Service1
 
             objTran.Rollback()
             Console.WriteLine(e.ToString())
-            Dim errorMessage As String
-            errorMessage = e.Message
             Console.Write("Neither record is written to the database!")
             Throw
 
@@ -334,10 +328,6 @@ Public Class Service1
             objTran.Rollback()
 
             Console.WriteLine(e.ToString())
-
-            Dim errorMessage As String
-
-            errorMessage = e.Message
 
             Console.Write("Neither record is written to the database!")
 
@@ -385,10 +375,6 @@ Public Class Service1
             objTran.Rollback()
 
             Console.WriteLine(e.ToString())
-
-            Dim errorMessage As String
-
-            errorMessage = e.Message
 
             Console.Write("Neither record is written to the database!")
 
